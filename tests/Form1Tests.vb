@@ -10,96 +10,103 @@ Public Class Form1Tests
 
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly Win1251 As Encoding = Encoding.GetEncoding(1251)
-    Private ReadOnly Form As New Form1()
+    Private ReadOnly Window As New Form1()
 
     Public Sub New()
         Directory.CreateDirectory(Dir)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Form.Dispose()
+        Window.Dispose()
         Directory.Delete(Dir, True)
     End Sub
 
     Private Function Find(name As String) As Control
-        Return Form.Controls.Find(name, True)(0)
+        Return Window.Controls.Find(name, True)(0)
     End Function
 
     ' Shows the form (its Load restores My.Settings), then fills in the payer data and the folder.
-    Private Sub Open(month As String, Optional nomer As String = "01")
-        Form.Show()
+    Private Sub Open(month As String)
+        Window.Show()
         Find("LabelDir").Text = Dir
         Find("TextBoxOKPO").Text = "12345678"
         Find("TextBoxDPI").Text = "2650"
         Find("TextBoxYear").Text = "2024"
         Find("TextBoxMonth").Text = month
-        Find("TextBoxNomer").Text = nomer
+        Find("TextBoxNomer").Text = "01"
         Find("TextBoxNomerDod5").Text = "01"
         CType(Find("ListBoxMesKv"), ListBox).SelectedIndex = 0
         CType(Find("CheckBoxSort"), CheckBox).Checked = False
     End Sub
 
-    ' Clicks "Виконати" and returns the text of any message box it showed, closing the box.
-    Private Function Run() As String
+    ' Clicks "Виконати" (or does the given action) and returns the text of any message box it
+    ' showed, closing the box.
+    Private Function Run(Optional action As Action = Nothing) As String
         Dim shown As String = ""
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick,
             Sub()
-                For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot Form).ToList()
+                For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot Window).ToList()
                     ' Mono's message box keeps its text in this field.
                     shown &= box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
                     box.Close()
                 Next
             End Sub
         timer.Start()
-        CType(Find("ButtonDo"), Button).PerformClick()
+        If action Is Nothing Then CType(Find("ButtonDo"), Button).PerformClick() Else action()
         timer.Dispose()
         Return shown
     End Function
+
+    ' Moves the focus into the named box, then out of it.
+    Private Sub LeaveBox(name As String)
+        Find(name).Focus()
+        Find("TextBoxNomerDod5").Focus()
+    End Sub
 
     ' Writes a register named as the program looks it up: DPI + code + schema + "05100" + "00000" +
     ' register № + period type + month + year + DPI.
     Private Sub Register(schema As String, nomer As String, type As String, month As String, rows As String)
         Dim boss = If(schema = "F12015", "<HFO>Іваненко</HFO>", "<HBOS>Іваненко</HBOS>")
         File.WriteAllText(Path.Combine(Dir, "26500012345678" & schema & "0510000000" & nomer & type & month & "20242650.xml"),
-            "<?xml version=""1.0"" encoding=""windows-1251""?>" & vbLf &
-            "<DECLAR xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:noNamespaceSchemaLocation=""" & schema & "05.xsd"">" & vbLf &
-            vbTab & "<DECLARHEAD>" & vbLf &
-            vbTab & vbTab & "<C_DOC>" & Left(schema, 3) & "</C_DOC>" & vbLf &
-            vbTab & vbTab & "<C_DOC_SUB>" & Right(schema, 3) & "</C_DOC_SUB>" & vbLf &
-            vbTab & vbTab & "<C_DOC_VER>5</C_DOC_VER>" & vbLf &
-            vbTab & vbTab & "<C_DOC_CNT>1</C_DOC_CNT>" & vbLf &
-            vbTab & vbTab & "<PERIOD_MONTH>" & Val(month) & "</PERIOD_MONTH>" & vbLf &
-            vbTab & vbTab & "<PERIOD_TYPE>" & type & "</PERIOD_TYPE>" & vbLf &
-            vbTab & "</DECLARHEAD>" & vbLf &
-            vbTab & "<DECLARBODY>" & vbLf &
-            vbTab & vbTab & "<HNAME>ТОВ Тест</HNAME>" & vbLf &
-            vbTab & vbTab & "<HTIN>99999999</HTIN>" & vbLf &
-            vbTab & vbTab & "<HNPDV>123456789012</HNPDV>" & vbLf &
-            vbTab & vbTab & "<HDDGVUM>01012024</HDDGVUM>" & vbLf &
-            vbTab & vbTab & "<HNDGVUM>5</HNDGVUM>" & vbLf &
-            rows &
-            vbTab & vbTab & boss & vbLf &
-            vbTab & vbTab & "<HBUH>Петренко</HBUH>" & vbLf &
-            vbTab & vbTab & "<HFILL>01012024</HFILL>" & vbLf &
-            vbTab & "</DECLARBODY>" & vbLf &
-            "</DECLAR>" & vbLf, Win1251)
+$"<?xml version=""1.0"" encoding=""windows-1251""?>
+<DECLAR xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:noNamespaceSchemaLocation=""{schema}05.xsd"">
+<DECLARHEAD>
+<C_DOC>{Left(schema, 3)}</C_DOC>
+<C_DOC_SUB>{Right(schema, 3)}</C_DOC_SUB>
+<C_DOC_VER>5</C_DOC_VER>
+<C_DOC_CNT>1</C_DOC_CNT>
+<PERIOD_MONTH>{Val(month)}</PERIOD_MONTH>
+<PERIOD_TYPE>{type}</PERIOD_TYPE>
+</DECLARHEAD>
+<DECLARBODY>
+<HNAME>ТОВ Тест</HNAME>
+<HTIN>99999999</HTIN>
+<HNPDV>123456789012</HNPDV>
+<HDDGVUM>01012024</HDDGVUM>
+<HNDGVUM>5</HNDGVUM>
+{rows}{boss}
+<HBUH>Петренко</HBUH>
+<HFILL>01012024</HFILL>
+</DECLARBODY>
+</DECLAR>
+", Win1251)
     End Sub
 
-    ' One row of table 1 (issued invoices): type G4, buyer code G6 (Nothing: a nil cell), sum G8, tax G9.
+    ' One cell of a table row; Nothing gives a nil cell.
+    Private Shared Function Cell(tag As String, row As Integer, value As String) As String
+        Return If(value Is Nothing, $"<{tag} xsi:nil=""true"" ROWNUM=""{row}""/>", $"<{tag} ROWNUM=""{row}"">{value}</{tag}>") & vbLf
+    End Function
+
+    ' One row of table 1 (issued invoices): type G4, buyer code G6, sum G8, tax G9.
     Private Shared Function T1(row As Integer, type As String, code As String, sum As String, tax As String) As String
-        Dim cell = Function(g As String, v As String) If(v Is Nothing,
-            "<T1RXXXXG" & g & " xsi:nil=""true"" ROWNUM=""" & row & """/>" & vbLf,
-            "<T1RXXXXG" & g & " ROWNUM=""" & row & """>" & v & "</T1RXXXXG" & g & ">" & vbLf)
-        Return cell("4", type) & cell("6", code) & cell("8", sum) & cell("9", tax)
+        Return Cell("T1RXXXXG4", row, type) & Cell("T1RXXXXG6", row, code) & Cell("T1RXXXXG8", row, sum) & Cell("T1RXXXXG9", row, tax)
     End Function
 
     ' One row of table 2 (received invoices): date G3D, type G5, seller code G7, G9/G10, G13/G14.
     Private Shared Function T2(row As Integer, day As String, type As String, code As String, sum As String, tax As String, Optional sumNo As String = Nothing, Optional taxNo As String = Nothing) As String
-        Dim cell = Function(g As String, v As String) If(v Is Nothing,
-            "<T2RXXXXG" & g & " xsi:nil=""true"" ROWNUM=""" & row & """/>" & vbLf,
-            "<T2RXXXXG" & g & " ROWNUM=""" & row & """>" & v & "</T2RXXXXG" & g & ">" & vbLf)
-        Return cell("3D", day) & cell("5", type) & cell("7", code) & cell("9", sum) & cell("10", tax) & cell("13", sumNo) & cell("14", taxNo)
+        Return Cell("T2RXXXXG3D", row, day) & Cell("T2RXXXXG5", row, type) & Cell("T2RXXXXG7", row, code) & Cell("T2RXXXXG9", row, sum) &
+            Cell("T2RXXXXG10", row, tax) & Cell("T2RXXXXG13", row, sumNo) & Cell("T2RXXXXG14", row, taxNo)
     End Function
 
     ' The appendix file's lines, without their indentation.
@@ -120,8 +127,8 @@ Public Class Form1Tests
         settings("KodOKPO") = 123456.0
         settings("IndexListBoxMesKv") = CByte(1)
         settings("SortTIN") = True
-        Form.Show()
-        Assert.Equal("Створення додатку 5 з реєстру податкових накладних (1.29.21)", Form.Text)
+        Window.Show()
+        Assert.Equal("Створення додатку 5 з реєстру податкових накладних (1.29.21)", Window.Text)
         Assert.Equal("01", Find("TextBoxNomer").Text)
         Assert.Equal("07", Find("TextBoxNomerDod5").Text)
         Assert.Equal("00123456", Find("TextBoxOKPO").Text)
@@ -163,6 +170,148 @@ Public Class Form1Tests
             "<HFILL>" & today & "</HFILL>", "<HBOS>Іваненко</HBOS>", "<HBUH>Петренко</HBUH>", "</DECLARBODY>", "</DECLAR>"},
             Appendix("J02151031000000001103"))
         Assert.Equal(Path.Combine(Dir, "26500012345678J0215103100000000110320242650.xml"), Find("LabelFile").Text.Replace("\", "/"))
+    End Sub
+
+    <Fact>
+    Public Sub FRegisterGivesFAppendixWithAccountantFirst()
+        Register("F12015", "01", "1", "03", T1(1, "ПНП", "100", "50", "10"))
+        Open("3")
+        Assert.Equal("", Run())
+        Dim lines = Appendix("F02151031000000001103")
+        Assert.Contains("<DECLAR xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:noNamespaceSchemaLocation=""F0215102.xsd"">", lines)
+        Assert.Contains("<C_DOC>F02</C_DOC>", lines)
+        Assert.Equal({"<HBUH>Петренко</HBUH>", "<HFO>Іваненко</HFO>", "</DECLARBODY>"}, lines.Skip(lines.Length - 4).Take(3))
+    End Sub
+
+    <Fact>
+    Public Sub QuarterMergesThreeMonthlyRegisters()
+        Register("J12015", "01", "1", "07", T1(1, "ПНП", "100", "10", "2") & T1(2, "ПНП", "200", "20", "4"))
+        Register("J12015", "02", "1", "08", T1(1, "ПНП", "300", "30", "6"))
+        Register("J12015", "03", "1", "09", T1(1, "ПНП", "100", "40", "8"))
+        Open("3")
+        CType(Find("ListBoxMesKv"), ListBox).SelectedIndex = 1
+        CType(Find("CheckBoxFromMes"), CheckBox).Checked = True
+        Find("TextBoxNomer2").Text = "02"
+        Find("TextBoxNomer3").Text = "03"
+        Assert.Equal("", Run())
+        Dim lines = Appendix("J02151031000000001209")
+        Assert.Contains("<PERIOD_MONTH>9</PERIOD_MONTH>", lines)
+        Assert.Contains("<PERIOD_TYPE>2</PERIOD_TYPE>", lines)
+        Assert.Contains("<HZKV>3</HZKV>", lines)
+        Assert.Equal({"100", "200", "300"}, Column(lines, "T1RXXXXG2"))
+        Assert.Equal({"50.00", "20.00", "30.00"}, Column(lines, "T1RXXXXG3"))
+    End Sub
+
+    <Fact>
+    Public Sub QuarterReadsQuarterlyRegister()
+        Register("J12015", "01", "2", "03", T1(1, "ПНП", "100", "10", "2"))
+        Open("1")
+        CType(Find("ListBoxMesKv"), ListBox).SelectedIndex = 1
+        Assert.Equal("", Run())
+        Dim lines = Appendix("J02151031000000001203")
+        Assert.Contains("<HZKV>1</HZKV>", lines)
+        Assert.Equal({"100"}, Column(lines, "T1RXXXXG2"))
+    End Sub
+
+    <Fact>
+    Public Sub OtherRegistersGiveTheirOwnAppendices()
+        Register("J12008", "01", "1", "03", T1(1, "ПНП", "851", "10", "2"))
+        Register("J12094", "01", "1", "03", T1(1, "ПНП", "942", "10", "2"))
+        Register("J12090", "01", "1", "03", T1(1, "ПНП", "92", "10", "2"))
+        Open("3")
+        Assert.Equal("", Run())
+        Dim perer = Appendix("J02851041000000001103")
+        Assert.Contains("<C_DOC_SUB>851</C_DOC_SUB>", perer)
+        Assert.Contains("<C_DOC_VER>4</C_DOC_VER>", perer)
+        Assert.Equal({"851"}, Column(perer, "T1RXXXXG2"))
+        Dim spec = Appendix("J02942031000000001103")
+        Assert.Contains("<C_DOC_SUB>942</C_DOC_SUB>", spec)
+        Assert.Contains("<HPV>100</HPV>", spec)
+        Assert.DoesNotContain("<HSG>1</HSG>", spec)
+        Assert.Equal({"942"}, Column(spec, "T1RXXXXG2"))
+        Dim sh = Appendix("J02092031000000001103")
+        Assert.Contains("<C_DOC_SUB>092</C_DOC_SUB>", sh)
+        Assert.Equal({"<HZ>1</HZ>", "<HSG>1</HSG>", "<HPV>100</HPV>"}, sh.SkipWhile(Function(l) l <> "<HZ>1</HZ>").Take(3))
+        Assert.Equal({"92"}, Column(sh, "T1RXXXXG2"))
+        Assert.Equal("", Find("LabelFile").Text.Trim())
+        Assert.EndsWith("J0285104100000000110320242650.xml", Find("LabelFilePererPred").Text)
+        Assert.EndsWith("J0294203100000000110320242650.xml", Find("LabelFileSpec").Text)
+        Assert.EndsWith("J0209203100000000110320242650.xml", Find("LabelFileSH").Text)
+    End Sub
+
+    <Fact>
+    Public Sub SortByTinOrdersRowsByCodeThenMonth()
+        Register("J12015", "01", "1", "03",
+            T1(1, "ПНП", "300", "10", "2") & T1(2, "ПНП", "100", "20", "4") & T1(3, "ПНП", "200", "30", "6") &
+            T2(1, "10032024", "ПНП", "555", "10", "2", "10", "2") & T2(2, "10022024", "ПНП", "555", "20", "4", "20", "4") &
+            T2(3, "10032024", "ПНП", "444", "30", "6", "30", "6"))
+        Open("3")
+        CType(Find("CheckBoxSort"), CheckBox).Checked = True
+        Assert.Equal("", Run())
+        Dim lines = Appendix("J02151031000000001103")
+        Assert.Equal({"100", "200", "300"}, Column(lines, "T1RXXXXG2"))
+        Assert.Equal({"20.00", "30.00", "10.00"}, Column(lines, "T1RXXXXG3"))
+        Assert.Equal({"444", "555", "555"}, Column(lines, "T2RXXXXG2"))
+        Assert.Equal({"03", "02", "03"}, Column(lines, "T2RXXXXG3A"))
+        Assert.Equal({"30.00", "20.00", "10.00"}, Column(lines, "T2RXXXXG4"))
+        Assert.Equal({"444", "555", "555"}, Column(lines, "T3RXXXXG2"))
+        Assert.Equal({"03", "02", "03"}, Column(lines, "T3RXXXXG3A"))
+    End Sub
+
+    <Fact>
+    Public Sub QuarterSwitchTurnsMonthIntoQuarterAndLabelsItsMonths()
+        Open("7")
+        CType(Find("ListBoxMesKv"), ListBox).SelectedIndex = 1
+        Assert.Equal("3", Find("TextBoxMonth").Text)
+        Assert.Equal("квартал:", Find("LabelMesKv").Text)
+        Assert.True(Find("CheckBoxFromMes").Visible)
+        Assert.False(Find("TextBoxNomer2").Visible)
+        CType(Find("CheckBoxFromMes"), CheckBox).Checked = True
+        Assert.Equal("№ реєстра (звітний) у липні:", Find("LabelMon1").Text)
+        Assert.Equal("серпні", Find("LabelMon2").Text)
+        Assert.Equal("вересні", Find("LabelMon3").Text)
+        Assert.True(Find("TextBoxNomer2").Visible)
+        Assert.True(Find("TextBoxNomer3").Visible)
+        CType(Find("ListBoxMesKv"), ListBox).SelectedIndex = 0
+        Assert.Equal("місяць:", Find("LabelMesKv").Text)
+        Assert.False(Find("CheckBoxFromMes").Visible)
+        Assert.False(Find("TextBoxNomer2").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub NoRegisterFoundWritesNothingAndListsTheNames()
+        Open("3")
+        Dim message = Run()
+        Assert.StartsWith("Жоден файл не знайдено:", message)
+        For Each schema In {"J12015", "F12015", "J12008", "J12094", "J12090"}
+            Assert.Contains(Dir & "\26500012345678" & schema & "05100000000110320242650.xml", message)
+        Next
+        Assert.Empty(Directory.GetFiles(Dir))
+    End Sub
+
+    <Fact>
+    Public Sub CorrectionsImportsAndUnpaidRowsAreLeftOut()
+        Register("J12015", "01", "1", "03",
+            T1(1, "РК", "101", "10", "2") & T1(2, "РКР", "102", "10", "2") & T1(3, "ПНЕУ", "103", "10", "2") & T1(4, "ПНП", "104", "10", "2") &
+            T2(1, "10032024", "ВМД", "201", "10", "2", "10", "2") & T2(2, "10032024", "ВМДР", "202", "10", "2", "10", "2") &
+            T2(3, "10032024", "ПНЕУ", "203", "10", "2", "10", "2") & T2(4, "10032024", "ПНП", "300000000000", "10", "2", "10", "2") &
+            T2(5, "10032024", "РК", "205", "10", "2", "10", "2") & T2(6, "10032024", "РКР", "206", "10", "2", "10", "2") &
+            T2(7, "10032024", "ПНП", "207", "10", "2", "10", "2"))
+        Open("3")
+        Assert.Equal("", Run())
+        Dim lines = Appendix("J02151031000000001103")
+        Assert.Equal({"104"}, Column(lines, "T1RXXXXG2"))
+        Assert.Equal({"207"}, Column(lines, "T2RXXXXG2"))
+        Assert.Equal({"205", "206", "207"}, Column(lines, "T3RXXXXG2"))
+    End Sub
+
+    <Fact>
+    Public Sub OutOfRangeInputIsRefusedOnLeave()
+        Open("13")
+        Assert.Equal("Введіть число від 1 до 12", Run(Sub() LeaveBox("TextBoxMonth")))
+        Find("TextBoxMonth").Text = "3"
+        Find("TextBoxOKPO").Text = "12"
+        Assert.Equal("Введіть коректний код ЄРДПОУ (від 6 до 10 знаків)", Run(Sub() LeaveBox("TextBoxOKPO")))
     End Sub
 
 End Class
