@@ -1222,6 +1222,8 @@ L4:     Next
 
         LabelFile.Text = " "
         LabelFileSH.Text = " "
+        LabelFilePererPred.Text = " "
+        LabelFileSpec.Text = " "
 
         IFOstr = LabelDir.Text
 

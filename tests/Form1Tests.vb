@@ -237,6 +237,9 @@ $"<?xml version=""1.0"" encoding=""windows-1251""?>
         Assert.EndsWith("J0285104100000000110320242650.xml", Find("LabelFilePererPred").Text)
         Assert.EndsWith("J0294203100000000110320242650.xml", Find("LabelFileSpec").Text)
         Assert.EndsWith("J0209203100000000110320242650.xml", Find("LabelFileSH").Text)
+        File.Delete(Path.Combine(Dir, "26500012345678J1200805100000000110320242650.xml"))
+        Assert.Equal("", Run())
+        Assert.Equal("", Find("LabelFilePererPred").Text.Trim())
     End Sub
 
     <Fact>
