@@ -47,9 +47,14 @@ Public Class Form1Tests
         AddHandler timer.Tick,
             Sub()
                 For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot Window).ToList()
-                    ' Mono's message box keeps its text in this field.
-                    shown &= box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
-                    box.Close()
+                    ' Mono's message box keeps its text in this field; the folder dialog has none and is closed with its OK button.
+                    Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                    If text Is Nothing Then
+                        box.AcceptButton.PerformClick()
+                    Else
+                        shown &= text.GetValue(box)
+                        box.Close()
+                    End If
                 Next
             End Sub
         timer.Start()
@@ -306,6 +311,63 @@ $"<?xml version=""1.0"" encoding=""windows-1251""?>
         Assert.Equal({"104"}, Column(lines, "T1RXXXXG2"))
         Assert.Equal({"207"}, Column(lines, "T2RXXXXG2"))
         Assert.Equal({"205", "206", "207"}, Column(lines, "T3RXXXXG2"))
+    End Sub
+
+    <Fact>
+    Public Sub FolderButtonFillsZeroCodesFromRegisterName()
+        Register("J12015", "01", "1", "03", "")
+        Open("3")
+        Find("TextBoxOKPO").Text = "0"
+        Find("TextBoxDPI").Text = "0"
+        Assert.Equal("", Run(Sub() CType(Find("ButtonDir"), Button).PerformClick()))
+        Assert.Equal(Dir, Find("LabelDir").Text)
+        Assert.Equal("12345678", Find("TextBoxOKPO").Text)
+        Assert.Equal("2650", Find("TextBoxDPI").Text)
+    End Sub
+
+    <Fact>
+    Public Sub EnterWalksTheBoxesInOrder()
+        Open("3")
+        CType(Find("ListBoxMesKv"), ListBox).SelectedIndex = 1
+        CType(Find("CheckBoxFromMes"), CheckBox).Checked = True
+        Find("TextBoxNomer2").Text = "02"
+        Find("TextBoxNomer3").Text = "03"
+        Dim walk = {"TextBoxOKPO", "TextBoxDPI", "TextBoxMonth", "TextBoxYear", "TextBoxNomer", "TextBoxNomer2", "TextBoxNomer3", "TextBoxNomerDod5", "ButtonDo"}
+        Dim focused As New List(Of String)
+        Find(walk(0)).Focus()
+        Assert.Equal("", Run(
+            Sub()
+                For Each name In walk.Take(walk.Length - 1)
+                    GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Find(name), {New KeyEventArgs(Keys.Enter)})
+                    focused.Add(Window.ActiveControl.Name)
+                Next
+            End Sub))
+        Assert.Equal(walk.Skip(1), focused)
+    End Sub
+
+    <Fact>
+    Public Sub InputsAreKeptForTheNextStart()
+        Window.Show()
+        Dim list = CType(Find("ListBoxMesKv"), ListBox), sort = CType(Find("CheckBoxSort"), CheckBox)
+        ' Month/quarter and sort the other way than the last start left them.
+        Dim index = 1 - list.SelectedIndex, sorted = Not sort.Checked
+        list.SelectedIndex = index
+        sort.Checked = sorted
+        Dim inputs As New Dictionary(Of String, String) From {
+            {"LabelDir", Dir}, {"TextBoxOKPO", "87654321"}, {"TextBoxDPI", "1234"}, {"TextBoxMonth", "2"}, {"TextBoxYear", "2025"},
+            {"TextBoxNomer", "04"}, {"TextBoxNomer2", "05"}, {"TextBoxNomer3", "06"}, {"TextBoxNomerDod5", "08"}}
+        For Each box In inputs
+            Find(box.Key).Text = box.Value
+        Next
+        Run()
+        Using again As New Form1()
+            again.Show()
+            For Each box In inputs
+                Assert.Equal(box.Value, again.Controls.Find(box.Key, True)(0).Text)
+            Next
+            Assert.Equal(index, CType(again.Controls.Find("ListBoxMesKv", True)(0), ListBox).SelectedIndex)
+            Assert.Equal(sorted, CType(again.Controls.Find("CheckBoxSort", True)(0), CheckBox).Checked)
+        End Using
     End Sub
 
     <Fact>
