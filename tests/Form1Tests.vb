@@ -21,8 +21,8 @@ Public Class Form1Tests
         Directory.Delete(Dir, True)
     End Sub
 
-    Private Function Find(name As String) As Control
-        Return Window.Controls.Find(name, True)(0)
+    Private Function Find(name As String, Optional owner As Form = Nothing) As Control
+        Return If(owner, Window).Controls.Find(name, True)(0)
     End Function
 
     ' Shows the form (its Load restores My.Settings), then fills in the payer data and the folder.
@@ -363,10 +363,10 @@ $"<?xml version=""1.0"" encoding=""windows-1251""?>
         Using again As New Form1()
             again.Show()
             For Each box In inputs
-                Assert.Equal(box.Value, again.Controls.Find(box.Key, True)(0).Text)
+                Assert.Equal(box.Value, Find(box.Key, again).Text)
             Next
-            Assert.Equal(index, CType(again.Controls.Find("ListBoxMesKv", True)(0), ListBox).SelectedIndex)
-            Assert.Equal(sorted, CType(again.Controls.Find("CheckBoxSort", True)(0), CheckBox).Checked)
+            Assert.Equal(index, CType(Find("ListBoxMesKv", again), ListBox).SelectedIndex)
+            Assert.Equal(sorted, CType(Find("CheckBoxSort", again), CheckBox).Checked)
         End Using
     End Sub
 
