@@ -108,8 +108,8 @@ Public Class Form1
                 ' Conversion errors are swallowed and the scan moves on to the next file.
                 Try 'Перевірка 4-х останніх знаків, має бути .xml
                     If Len(ifile) = 47 AndAlso Mid(ifile, Len(ifile) - 3, 4) = ".xml" Then
-                        If CInt(TextBoxOKPO.Text) = 0 Then
-                            TextBoxOKPO.Text = CInt(Mid(ifile, 5, 10))
+                        If CLng(TextBoxOKPO.Text) = 0 Then
+                            TextBoxOKPO.Text = CLng(Mid(ifile, 5, 10))
                         End If
                         If CInt(TextBoxDPI.Text) = 0 Then
                             TextBoxDPI.Text = CInt(Mid(ifile, 1, 4))
@@ -420,8 +420,9 @@ L1:
 
 #Region "Очищение переменных"
     ''' <summary>
-    ''' Reallocates all work arrays. Grouping uses LastIndexOf over the whole key arrays, so stale
-    ''' keys would otherwise merge with new rows.
+    ''' Reallocates all work arrays and resets the signature lines to their defaults. Grouping
+    ''' uses LastIndexOf over the whole key arrays, so stale keys would otherwise merge with new
+    ''' rows.
     ''' </summary>
     Public Sub ClearPeremens()
         'Стираем прошлый раз созданный массив
@@ -430,6 +431,7 @@ L1:
         RjdA1 = 0 : RjdA2 = 0
         AllSum = 0 : AllPDV = 0
         SumInsi = 0 : SumInsiPDV = 0
+        FIO_Boss = "" : FIO_Buch = "<HBUH xsi:nil=" & Chr(34) & "true" & Chr(34) & "/>"
 
         Array1Kod = Nothing : Array1Tip = Nothing : Array1Sum = Nothing : Array1PDV = Nothing
         Array1Znac = Nothing : Array1Sort = Nothing : Array1Suma = Nothing : Array1SumaPDV = Nothing
@@ -1281,9 +1283,10 @@ L4:     Next
         IFO6 = IFOstr & "\" & IFO6
 
         If My.Computer.FileSystem.FileExists(IFO) Then FlagIFO1 = True : FileO1 = New StreamReader(IFO, Encoding.GetEncoding(1251))
-        ' This is checked after IFO, so when both files exist the F register is the one read. The
-        ' output name gets "F" at character 15, which must happen before the folder is prefixed
-        ' below.
+        ' This is checked after IFO, so when both files exist the F register is the one read and
+        ' the first reader is closed. The output name gets "F" at character 15, which must happen
+        ' before the folder is prefixed below.
+        If FlagIFO1 And My.Computer.FileSystem.FileExists(IFO6) Then FileO1.Close()
         If My.Computer.FileSystem.FileExists(IFO6) Then FlagIFO4 = True : NewIFO = Mid(NewIFO, 1, 14) & "F" & Mid(NewIFO, 16, Len(NewIFO) - 15) : FileO1 = New StreamReader(IFO6, Encoding.GetEncoding(1251))
         If My.Computer.FileSystem.FileExists(IFO3) Then FlagIFO2 = True : FileO2 = New StreamReader(IFO3, Encoding.GetEncoding(1251))
         If My.Computer.FileSystem.FileExists(IFO5) Then FlagIFO5 = True : FileO5 = New StreamReader(IFO5, Encoding.GetEncoding(1251))
@@ -1367,6 +1370,7 @@ L5:         RjdA1 = RjdT1 : RjdA2 = RjdT2
                     Obrabotka_FailReestr()
 L6:             Loop
                 FileO4.Close()
+                FlagIFO = True
             End If
 
         End If
@@ -1446,6 +1450,11 @@ L6:             Loop
 L1b:
         Exit Sub
 L4:
+        ' The readers and the output are closed, so no file stays locked.
+        If FileDodatok5 IsNot Nothing Then FileDodatok5.Close()
+        For Each Reader As StreamReader In {FileO1, FileO2, FileO3, FileO4, FileO5, FileO6}
+            If Reader IsNot Nothing Then Reader.Close()
+        Next
         MsgBox(Err.Description)
         Resume L1b
     End Sub

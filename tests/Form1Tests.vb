@@ -205,6 +205,13 @@ $"<?xml version=""1.0"" encoding=""windows-1251""?>
         Assert.Contains("<HZKV>3</HZKV>", lines)
         Assert.Equal({"100", "200", "300"}, Column(lines, "T1RXXXXG2"))
         Assert.Equal({"50.00", "20.00", "30.00"}, Column(lines, "T1RXXXXG3"))
+        ' Only the third month's register: it alone gives the appendix, totals included.
+        File.Delete(Path.Combine(Dir, "26500012345678J1201505100000000110720242650.xml"))
+        File.Delete(Path.Combine(Dir, "26500012345678J1201505100000000210820242650.xml"))
+        Assert.Equal("", Run())
+        lines = Appendix("J02151031000000001209")
+        Assert.Equal({"100"}, Column(lines, "T1RXXXXG2"))
+        Assert.Contains("</DECLAR>", lines)
     End Sub
 
     <Fact>
