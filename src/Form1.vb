@@ -1286,8 +1286,7 @@ L4:     Next
         ' This is checked after IFO, so when both files exist the F register is the one read and
         ' the first reader is closed. The output name gets "F" at character 15, which must happen
         ' before the folder is prefixed below.
-        If FlagIFO1 And My.Computer.FileSystem.FileExists(IFO6) Then FileO1.Close()
-        If My.Computer.FileSystem.FileExists(IFO6) Then FlagIFO4 = True : NewIFO = Mid(NewIFO, 1, 14) & "F" & Mid(NewIFO, 16, Len(NewIFO) - 15) : FileO1 = New StreamReader(IFO6, Encoding.GetEncoding(1251))
+        If My.Computer.FileSystem.FileExists(IFO6) Then FlagIFO4 = True : NewIFO = Mid(NewIFO, 1, 14) & "F" & Mid(NewIFO, 16, Len(NewIFO) - 15) : FileO1?.Close() : FileO1 = New StreamReader(IFO6, Encoding.GetEncoding(1251))
         If My.Computer.FileSystem.FileExists(IFO3) Then FlagIFO2 = True : FileO2 = New StreamReader(IFO3, Encoding.GetEncoding(1251))
         If My.Computer.FileSystem.FileExists(IFO5) Then FlagIFO5 = True : FileO5 = New StreamReader(IFO5, Encoding.GetEncoding(1251))
         If My.Computer.FileSystem.FileExists(NewIFO4) Then FlagIFO3 = True : FileO6 = New StreamReader(NewIFO4, Encoding.GetEncoding(1251))
@@ -1451,9 +1450,9 @@ L1b:
         Exit Sub
 L4:
         ' The readers and the output are closed, so no file stays locked.
-        If FileDodatok5 IsNot Nothing Then FileDodatok5.Close()
+        FileDodatok5?.Close()
         For Each Reader As StreamReader In {FileO1, FileO2, FileO3, FileO4, FileO5, FileO6}
-            If Reader IsNot Nothing Then Reader.Close()
+            Reader?.Close()
         Next
         MsgBox(Err.Description)
         Resume L1b
