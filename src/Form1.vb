@@ -48,8 +48,8 @@ Public Class Form1
     Dim Array3PDV(RazmerArrays) As Double
     Dim Mont As Byte, Mont2 As Byte, Mont3 As Byte
     Dim IsFromMesMes As Boolean = False
-    Dim IsFromMesКv As Boolean = False
-    Dim IsFromКvKv As Boolean = False
+    Dim IsFromMesKv As Boolean = False
+    Dim IsFromKvKv As Boolean = False
     Dim FileDodatok5 As StreamWriter
     Dim IsBody As Boolean
     Dim FIO_Boss As String = ""
@@ -523,7 +523,7 @@ L1:
 
         ' A quarter built from monthly registers gets the quarter's last month and period type 2;
         ' for example, quarter 3 gives PERIOD_MONTH 9.
-        If IsFromMesКv = True Then
+        If IsFromMesKv = True Then
             If InStr(1, StrText, "<PERIOD_MONTH>", vbTextCompare) > 0 Then StrText = ("" & Chr(9) & Chr(9) & "<PERIOD_MONTH>" & Mont3 & "</PERIOD_MONTH>")
             If InStr(1, StrText, "<PERIOD_TYPE>", vbTextCompare) > 0 Then StrText = ("" & Chr(9) & Chr(9) & "<PERIOD_TYPE>2</PERIOD_TYPE>")
         End If
@@ -1171,8 +1171,8 @@ L4:     Next
         'Поиск считываем ли все месяцы, или из месяц-год можем сделать квартал определенного наляг.год
         Dim FlagIFO As Boolean = False
         IsFromMesMes = False
-        IsFromMesКv = False
-        IsFromКvKv = False
+        IsFromMesKv = False
+        IsFromKvKv = False
 
 
         If ListBoxMesKv.SelectedIndex = 0 Then
@@ -1202,7 +1202,7 @@ L4:     Next
                         Mont2 = 11
                         Mont3 = 12
                 End Select
-                IsFromMesКv = True
+                IsFromMesKv = True
             Else 'Если берутся подсчитанные раньше значения за квартал, то имеется только один месяц
                 Select Case TextBoxMonth.Text
                     Case 1
@@ -1214,7 +1214,7 @@ L4:     Next
                     Case 4
                         Mont = 12
                 End Select
-                IsFromКvKv = True
+                IsFromKvKv = True
             End If
         End If
 
@@ -1239,7 +1239,7 @@ L4:     Next
         IFO = IFO & Schema
         IFO = IFO & "05" & "1" & "00"
         IFO = IFO & "00000" & Format(Val(TextBoxNomer.Text), "00")
-        If IsFromКvKv = True Then
+        If IsFromKvKv = True Then
             IFO = IFO & "2"
         Else
             IFO = IFO & "1"
@@ -1257,7 +1257,7 @@ L4:     Next
         ' IFO4 is characters 33–35, the period type and month, e.g. "103". For a quarter built
         ' from months it becomes "2" plus the third month, e.g. "209", so the output is quarterly.
         IFO4 = Mid(IFO, 33, 3)
-        If IsFromMesКv = True Then
+        If IsFromMesKv = True Then
             ' Later months keep characters 1–30, take their own register number and month, and use
             ' monthly type "1". Mid(IFO, 36, 14) returns only the 12 characters that remain.
             IFO1 = Mid(IFO, 1, 30) & Format(Val(TextBoxNomer2.Text), "00") & "1" & Format(Mont2, "00") & Mid(IFO, 36, 14)
@@ -1296,7 +1296,7 @@ L4:     Next
         NewIFOPererPred = IFOstr & "\" & NewIFOPererPred
         NewIFOSpec = IFOstr & "\" & NewIFOSpec
 
-        If IsFromMesКv = True Then
+        If IsFromMesKv = True Then
             If My.Computer.FileSystem.FileExists(IFO1) Then FlagMes2 = True : FileO3 = New StreamReader(IFO1, Encoding.GetEncoding(1251))
             If My.Computer.FileSystem.FileExists(IFO2) Then FlagMes3 = True : FileO4 = New StreamReader(IFO2, Encoding.GetEncoding(1251))
         End If
@@ -1329,7 +1329,7 @@ L3:         Loop
         ' 12, row 1 of the next file lands at index 13.
         RjdA1 = RjdT1 : RjdA2 = RjdT2 'Добавка к Ряду в программе, которая в общем массиве сработает, если есть корректировки, для увеличения номера строки для последующей раскладки.
 
-        If IsFromMesКv = True Then
+        If IsFromMesKv = True Then
             If FlagMes2 Then
                 IsBody = False
                 ' The writer is opened here only when no earlier file opened it; that file then
